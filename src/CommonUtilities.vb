@@ -50,14 +50,12 @@ Public Class CommonUtilities
             '' Settings for the source Folder
             With sourceFolderDialog
                 .Description = "Browse for Zip Source Folder"
-                ' On Cancel, SelectedPath keeps this value, so the caller gets C:\Temp\ whether or
-                ' not a folder was picked.
                 .SelectedPath = "C:\Temp\" ''Initial Path
                 .ShowNewFolderButton = False ''Don't create new Folders here
             End With '' Source Folder Dialog
 
             '' Pop up the dialog
-            sourceFolderDialog.ShowDialog()
+            If sourceFolderDialog.ShowDialog() <> DialogResult.OK Then Return "" ''Cancel: no folder chosen
 
             '' Return the fullpath
             Return sourceFolderDialog.SelectedPath
@@ -75,14 +73,12 @@ Public Class CommonUtilities
             '' Settings for the Extract Folder
             With extractFolderDialog
                 .Description = "Browse for Zip Extract Folder"
-                ' On Cancel, SelectedPath keeps this value, so the caller gets C:\Temp\ whether or
-                ' not a folder was picked.
                 .SelectedPath = "C:\Temp\" ''Initial Path
                 .ShowNewFolderButton = True ''Create new Folders here so I can pick it
             End With '' Extract Folder Dialog
 
             '' Pop up the dialog
-            extractFolderDialog.ShowDialog()
+            If extractFolderDialog.ShowDialog() <> DialogResult.OK Then Return "" ''Cancel: no folder chosen
 
             '' Return the fullpath
             Return extractFolderDialog.SelectedPath

@@ -70,13 +70,13 @@ Public Class CommonUtilitiesTests
     End Sub
 
     <Fact>
-    Public Sub CancelReturnsTheDefaults()
+    Public Sub CancelReturnsEmpty()
         CancelDialog("Select Zip File")
         Assert.Equal("", utilities.BrowseForZipFile())
         CancelDialog("Browse for Zip Source Folder")
-        Assert.Equal("C:\Temp\", utilities.BrowseForSourceFolder())
+        Assert.Equal("", utilities.BrowseForSourceFolder())
         CancelDialog("Browse for Zip Extract Folder")
-        Assert.Equal("C:\Temp\", utilities.BrowseForExtractFolder())
+        Assert.Equal("", utilities.BrowseForExtractFolder())
     End Sub
 
     <Fact>
