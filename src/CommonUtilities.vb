@@ -93,10 +93,10 @@ Public Class CommonUtilities
 
         Try
             '' First kill all of the files in this folder
-            Dim installDirInfo As New System.IO.DirectoryInfo(FolderPath)
+            Dim folderInfo As New System.IO.DirectoryInfo(FolderPath)
             ' The file list is read once, so files created during the loop are not deleted. A
             ' read-only file makes File.Delete throw.
-            Dim fileObj() As System.IO.FileInfo = installDirInfo.GetFiles()
+            Dim fileObj() As System.IO.FileInfo = folderInfo.GetFiles()
             Dim filObj As System.IO.FileInfo
             For Each filObj In fileObj
                 '' Delete the file
@@ -119,8 +119,8 @@ Public Class CommonUtilities
             DeleteDirectoryFiles(FolderPath)
 
             '' Then do the subfolders - recursively
-            Dim installDirInfo As New System.IO.DirectoryInfo(FolderPath)
-            Dim dirObj() As System.IO.DirectoryInfo = installDirInfo.GetDirectories()
+            Dim folderInfo As New System.IO.DirectoryInfo(FolderPath)
+            Dim dirObj() As System.IO.DirectoryInfo = folderInfo.GetDirectories()
             Dim dirInfo As System.IO.DirectoryInfo
             For Each dirInfo In dirObj
                 '' Delete the subfolder contents 
