@@ -96,11 +96,11 @@ Public Class CommonUtilities
             Dim folderInfo As New System.IO.DirectoryInfo(FolderPath)
             ' The file list is read once, so files created during the loop are not deleted. A
             ' read-only file makes File.Delete throw.
-            Dim fileObj() As System.IO.FileInfo = folderInfo.GetFiles()
-            Dim filObj As System.IO.FileInfo
-            For Each filObj In fileObj
+            Dim files() As System.IO.FileInfo = folderInfo.GetFiles()
+            Dim fileInfo As System.IO.FileInfo
+            For Each fileInfo In files
                 '' Delete the file
-                File.Delete(filObj.FullName)
+                File.Delete(fileInfo.FullName)
             Next
 
         Catch ex As Exception
