@@ -120,9 +120,9 @@ Public Class CommonUtilities
 
             '' Then do the subfolders - recursively
             Dim folderInfo As New System.IO.DirectoryInfo(FolderPath)
-            Dim dirObj() As System.IO.DirectoryInfo = folderInfo.GetDirectories()
+            Dim subfolders() As System.IO.DirectoryInfo = folderInfo.GetDirectories()
             Dim dirInfo As System.IO.DirectoryInfo
-            For Each dirInfo In dirObj
+            For Each dirInfo In subfolders
                 '' Delete the subfolder contents 
                 DeleteDirectoryContents(dirInfo.FullName)
 
